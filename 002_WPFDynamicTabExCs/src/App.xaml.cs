@@ -1,0 +1,15 @@
+using WPFDynamicTabExCs;
+using System.Windows;
+using System.Windows.Controls;
+
+
+
+namespace WPFDynamicTabExCs
+{
+    /// <summary>
+    /// Interaction logic for App.xaml
+    /// </summary>
+    public partial class App : Application
+    {
+    }
+}
