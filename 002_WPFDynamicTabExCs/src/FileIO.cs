@@ -9,7 +9,7 @@ namespace WPFDynamicTabExCs
     /// Helper that moves text between a file and an editor control, choosing RTF or plain text by
     /// the file extension.
     /// </summary>
-    class FileIO
+    public class FileIO
     {
         /// <summary>
         /// Returns the chosen file's short name on success, or null on cancel, an unsupported
