@@ -65,6 +65,7 @@ namespace WPFDynamicTabExCs
             // unique among tabs.
             tab.Name = string.Format("document{0}", count);
             tab.HeaderTemplate = tabDynamic.FindResource("TabHeader") as DataTemplate;
+            tab.MouseDoubleClick += tab_MouseDoubleClick;
 
             //add controls to tab
             RichTextBox tb = new RichTextBox();
