@@ -121,8 +121,7 @@ Class MainWindow
 
         Dim tabName As String = TryCast(sender, Button).CommandParameter.ToString
 
-        ' The close button passes the tab's Name, and SingleOrDefault throws if more than one tab
-        ' has that Name.
+        ' The close button passes the tab's Name, which CorrectTabHeaders keeps unique.
         Dim tabToRemove As TabItem = tabDynamic.Items.Cast(Of TabItem)().Where(Function(i) i.Name.Equals(tabName)).SingleOrDefault()
 
         If tabToRemove IsNot Nothing Then
@@ -145,8 +144,10 @@ Class MainWindow
     Private Function CorrectTabHeaders(ByVal tabItemList As List(Of TabItem)) As List(Of TabItem)
         ' The last entry is the "+" tab and is skipped. Any header containing "Document" is set to
         ' its 1-based position, so closing "Document 1" in [Document 1, Document 2, +] turns the
-        ' other tab into "Document 1". Tab Names stay as they were.
+        ' other tab into "Document 1". Each tab's Name is set by its position too, so Names stay
+        ' unique.
         For i As Integer = 0 To tabItemList.Count - 1 - 1
+            tabItemList(i).Name = "document" & i + 1
             If tabItemList(i).Header.ToString().ToCharArray().Last.Equals(i + 1) = False Then
                 If tabItemList(i).Header.Contains("Document") = True Then
                     tabItemList(i).Header = "Document " & i + 1

@@ -84,7 +84,7 @@ namespace WPFDynamicTabExCs
             //get the tab header item to be removed
             string tabName = (sender as Button).CommandParameter.ToString();
 
-            // Throws if two tabs share a Name, since SingleOrDefault allows at most one match.
+            // CorrectTabHeaders keeps Names unique, so SingleOrDefault finds at most one match.
             TabItem item = tabDynamic.Items.Cast<TabItem>().Where(i => i.Name.Equals(tabName)).SingleOrDefault();
             TabItem tab = item;
 
@@ -123,12 +123,14 @@ namespace WPFDynamicTabExCs
 
         /// <summary>
         /// Renumbers "Document" headers by position, skipping the final "+" tab; e.g. after closing
-        /// "Document 2" of three, "Document 3" becomes "Document 2". Tab Names are not renumbered.
+        /// "Document 2" of three, "Document 3" becomes "Document 2". Tab Names are set by position
+        /// too, so they stay unique.
         /// </summary>
         private List<TabItem> CorrectTabHeaders(List<TabItem> tabItemList)
         {
             for (int i = 0; i <= tabItemList.Count - 1 - 1 ; i++)
             {
+                tabItemList[i].Name = "document" + (i + 1).ToString();
                 // Compares a char with a boxed int, which is never equal, so every header
                 // containing "Document" is rewritten.
                 if (!tabItemList[i].Header.ToString().ToCharArray().Last().Equals((object)(i + 1)))
