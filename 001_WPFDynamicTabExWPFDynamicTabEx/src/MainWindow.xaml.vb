@@ -276,9 +276,10 @@ Class MainWindow
 
     Private Sub Open_Click(sender As Object, e As RoutedEventArgs) Handles AppCmdOpen.Click, AppCmdOpenQAT.Click, Open.Click
         ' The new tab is created first so that tab and activeRTBox point to it. The file dialog
-        ' then fills it and sets its header.
+        ' then fills it and sets its header; on cancel or error no name comes back and the tab
+        ' keeps its "Document N" header.
         Add_TabItem(sender, Nothing)
-        tab.Header = io.OpenFileDlg(activeRTBox)
+        tab.Header = If(io.OpenFileDlg(activeRTBox), tab.Header)
     End Sub
 
     Private Sub LoadUCRibbonButton_Click(sender As Object, e As RoutedEventArgs) Handles LoadUCRibbonButton.Click
