@@ -291,9 +291,8 @@ Class MainWindow
         RibbonWPF.IsEnabled = False
     End Sub
     Private Sub SaveAs_Click(sender As Object, e As RoutedEventArgs) Handles AppCmdSaveAs.Click, AppCmdSaveAsQAT.Click, SaveAs.Click
-        ' activeRTBox is the text box of the most recently created document tab, not the selected
-        ' tab.
-        io.SaveAsFileDlg(activeRTBox)
+        ' The selected tab's content is saved; FileIO saves only a RichTextBox.
+        io.SaveAsFileDlg(tabDynamic.SelectedContent)
     End Sub
     ''' <summary>
     ''' Removing toolbar buttons waits for Loaded, when the ribbon is fully built.
