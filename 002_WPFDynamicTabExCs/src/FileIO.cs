@@ -136,8 +136,8 @@ namespace WPFDynamicTabExCs
         }
 
         /// <summary>
-        /// Writes the whole document as RTF or plain text by extension; the result is false on
-        /// every path, so callers cannot tell success from failure.
+        /// Writes the whole document as RTF or plain text by extension; returns true once the file
+        /// is saved, false on cancel, another control type or an error.
         /// </summary>
         public bool SaveAsFileDlg(object ActiveTBox)
         {
@@ -179,8 +179,7 @@ namespace WPFDynamicTabExCs
 
                     String FlName = SaveAsFile.FileName;
                     SaveAsFile.Title = "Editor: " + FlName.ToString();
-                    // Returns false even after a successful save.
-                    return false;
+                    return true;
                 }
                 return false;
             }
