@@ -148,7 +148,7 @@ Class MainWindow
         ' unique.
         For i As Integer = 0 To tabItemList.Count - 1 - 1
             tabItemList(i).Name = "document" & i + 1
-            If tabItemList(i).Header.ToString().ToCharArray().Last.Equals(i + 1) = False Then
+            If tabItemList(i).Header.ToString().ToCharArray().LastOrDefault.Equals(i + 1) = False Then
                 If tabItemList(i).Header.Contains("Document") = True Then
                     tabItemList(i).Header = "Document " & i + 1
                 End If

@@ -133,7 +133,7 @@ namespace WPFDynamicTabExCs
                 tabItemList[i].Name = "document" + (i + 1).ToString();
                 // Compares a char with a boxed int, which is never equal, so every header
                 // containing "Document" is rewritten.
-                if (!tabItemList[i].Header.ToString().ToCharArray().Last().Equals((object)(i + 1)))
+                if (!tabItemList[i].Header.ToString().ToCharArray().LastOrDefault().Equals((object)(i + 1)))
                 {
                     if (tabItemList[i].Header.ToString().Contains("Document"))
                     {
