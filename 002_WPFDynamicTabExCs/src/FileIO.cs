@@ -46,11 +46,12 @@ namespace WPFDynamicTabExCs
                         case ".RTF":   //RichTextFormat File RTF
                             System.Windows.Controls.RichTextBox rt1 = (System.Windows.Controls.RichTextBox)ActiveTBox;
                             TextRange Rtr1 = new TextRange(rt1.Document.ContentStart, rt1.Document.ContentEnd);
-                            System.IO.FileStream fs1 = new System.IO.FileStream(OpenFile.FileName, System.IO.FileMode.Open);
-                            // Loading into a range spanning the whole document replaces its
-                            // existing content.
-                            Rtr1.Load(fs1, DataFormats.Rtf);
-                            fs1.Close();
+                            using (System.IO.FileStream fs1 = new System.IO.FileStream(OpenFile.FileName, System.IO.FileMode.Open))
+                            {
+                                // Loading into a range spanning the whole document replaces its
+                                // existing content.
+                                Rtr1.Load(fs1, DataFormats.Rtf);
+                            }
                             break;
                         default:       //Plain text file TXT or any other extention
                             System.Windows.Controls.RichTextBox rt = (System.Windows.Controls.RichTextBox)ActiveTBox;
