@@ -111,11 +111,10 @@ namespace WPFDynamicTabExCs
                         FileText = FileText.Replace(" " + Environment.NewLine, Environment.NewLine);
                         // Remove Space and Tab
                         FileText = FileText.Replace(" \t", "");
-                        // Remove Line-feeds and turn Carriage returns into LineBreaks for text consolidation
-                        FileText = FileText.Replace(char.ConvertFromUtf32(10), "");
-                        // After LF is stripped, each CR becomes a full newline, so CRLF, lone CR
-                        // and lone LF endings end up as: CRLF -> CRLF, CR -> CRLF, LF -> removed
-                        // (joining lines).
+                        // Turn CRLF and lone Line-feeds into Carriage returns, then Carriage returns into LineBreaks for text consolidation
+                        FileText = FileText.Replace(char.ConvertFromUtf32(13) + char.ConvertFromUtf32(10), char.ConvertFromUtf32(13)).Replace(char.ConvertFromUtf32(10), char.ConvertFromUtf32(13));
+                        // Each CR now becomes a full newline, so CRLF, lone CR and lone LF endings
+                        // all end up as one line break each.
                         FileText = FileText.Replace(char.ConvertFromUtf32(13), Environment.NewLine);
                         // Collapse triple line breaks
                         FileText = FileText.Replace(Environment.NewLine + Environment.NewLine + Environment.NewLine, Environment.NewLine);
