@@ -62,10 +62,9 @@ namespace WPFDynamicTabExCs
                             break;
                     }
 
-                    String FlName = OpenFile.FileName;
                     // Changes only the dialog object's title after it has closed, so nothing
                     // visible changes.
-                    OpenFile.Title = "Editor: " + FlName.ToString();
+                    OpenFile.Title = "Editor: " + OpenFile.FileName;
                     return OpenFile.SafeFileName;
                 }
                 else if (ActiveTBox.GetType().ToString() == "System.Windows.Controls.TextBox")
@@ -73,7 +72,6 @@ namespace WPFDynamicTabExCs
                     // For a TextBox the file goes through ReadTextLines, so the text is
                     // reformatted rather than loaded verbatim.
                     System.Windows.Controls.TextBox textbox = (System.Windows.Controls.TextBox)ActiveTBox;
-                    String FlName = OpenFile.FileName;
                     textbox.Text = ReadTextLines(OpenFile.FileName);
                     return OpenFile.SafeFileName;
                 }
@@ -93,11 +91,7 @@ namespace WPFDynamicTabExCs
         /// </summary>
         public string ReadTextLines(string FileName)
         {
-            string functionReturnValue = null;
-
-            System.IO.FileInfo f;
-            f = new System.IO.FileInfo(FileName);
-            functionReturnValue = null;
+            System.IO.FileInfo f = new System.IO.FileInfo(FileName);
             try
             {
                 // Length throws when the file is missing; that lands in the catch, which shows the
@@ -112,10 +106,10 @@ namespace WPFDynamicTabExCs
                         // Remove Space and Tab
                         FileText = FileText.Replace(" \t", "");
                         // Turn CRLF and lone Line-feeds into Carriage returns, then Carriage returns into LineBreaks for text consolidation
-                        FileText = FileText.Replace(char.ConvertFromUtf32(13) + char.ConvertFromUtf32(10), char.ConvertFromUtf32(13)).Replace(char.ConvertFromUtf32(10), char.ConvertFromUtf32(13));
+                        FileText = FileText.Replace("\r\n", "\r").Replace("\n", "\r");
                         // Each CR now becomes a full newline, so CRLF, lone CR and lone LF endings
                         // all end up as one line break each.
-                        FileText = FileText.Replace(char.ConvertFromUtf32(13), Environment.NewLine);
+                        FileText = FileText.Replace("\r", Environment.NewLine);
                         // Collapse triple line breaks
                         FileText = FileText.Replace(Environment.NewLine + Environment.NewLine + Environment.NewLine, Environment.NewLine);
                         // Remove ends
@@ -132,7 +126,7 @@ namespace WPFDynamicTabExCs
             {
                 MessageBox.Show(exc.Message);
             }
-            return functionReturnValue;
+            return null;
         }
 
         /// <summary>
@@ -177,8 +171,7 @@ namespace WPFDynamicTabExCs
                             break;
                     }
 
-                    String FlName = SaveAsFile.FileName;
-                    SaveAsFile.Title = "Editor: " + FlName.ToString();
+                    SaveAsFile.Title = "Editor: " + SaveAsFile.FileName;
                     return true;
                 }
                 return false;
