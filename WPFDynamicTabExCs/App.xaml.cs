@@ -1,4 +1,3 @@
-using WPFDynamicTabExCs;
 using System.Windows;
 using System.Windows.Controls;
 

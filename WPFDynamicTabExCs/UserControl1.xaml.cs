@@ -1,4 +1,3 @@
-using WPFDynamicTabExCs;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -85,8 +84,7 @@ namespace WPFDynamicTabExCs
             string tabName = (sender as Button).CommandParameter.ToString();
 
             // CorrectTabHeaders keeps Names unique, so SingleOrDefault finds at most one match.
-            TabItem item = tabDynamic.Items.Cast<TabItem>().Where(i => i.Name.Equals(tabName)).SingleOrDefault();
-            TabItem tab = item;
+            TabItem tab = tabDynamic.Items.Cast<TabItem>().Where(i => i.Name.Equals(tabName)).SingleOrDefault();
 
             if (tab != null)
             {
@@ -128,12 +126,12 @@ namespace WPFDynamicTabExCs
         /// </summary>
         private List<TabItem> CorrectTabHeaders(List<TabItem> tabItemList)
         {
-            for (int i = 0; i <= tabItemList.Count - 1 - 1 ; i++)
+            for (int i = 0; i < tabItemList.Count - 1; i++)
             {
                 tabItemList[i].Name = "document" + (i + 1).ToString();
                 // Compares a char with a boxed int, which is never equal, so every header
                 // containing "Document" is rewritten.
-                if (!tabItemList[i].Header.ToString().ToCharArray().LastOrDefault().Equals((object)(i + 1)))
+                if (!tabItemList[i].Header.ToString().ToCharArray().LastOrDefault().Equals(i + 1))
                 {
                     if (tabItemList[i].Header.ToString().Contains("Document"))
                     {
