@@ -168,12 +168,12 @@ namespace WPFDynamicTabExCs
         private void tab_MouseDoubleClick(object sender, MouseButtonEventArgs e)
         {
             TabItem tab = sender as TabItem;
-            TabProperty writer = new TabProperty();
+            TabProperty tabEdit = new TabProperty();
             // Header is assumed non-null here, as every tab gets a string header.
-            writer.txtTitle.Text = tab.Header.ToString();
-            if (writer.ShowDialog() == true)
+            tabEdit.txtTitle.Text = tab.Header.ToString();
+            if (tabEdit.ShowDialog() == true)
             {
-                tab.Header = writer.txtTitle.Text.Trim();
+                tab.Header = tabEdit.txtTitle.Text.Trim();
             }
         }
     }
