@@ -271,7 +271,7 @@ Class MainWindow
 
 
     Private Sub BackgroundWhiteRibbonButton_Click() Handles BackgroundWhiteRibbonButton.Click
-        RibbonWPF.Background = New SolidColorBrush(Color.FromRgb(255, 255, 255))
+        RibbonWPF.Background = New SolidColorBrush(Colors.White)
     End Sub
 
     Private Sub Open_Click(sender As Object, e As RoutedEventArgs) Handles AppCmdOpen.Click, AppCmdOpenQAT.Click, Open.Click
